@@ -1,0 +1,174 @@
+Imports Drugs
+
+Public Class UpdateTests
+    Implements IDisposable
+
+    Private ReadOnly Server As Net.HttpListener
+    Private ReadOnly Port As Integer
+    Private ReadOnly Data As String = IO.Path.Combine(IO.Path.GetTempPath(), "updateserver-data")
+
+    ''' <summary>
+    ''' Each test gets a new database and the update server on a free loopback port, serving a copy
+    ''' of its own data; the Info row, the program's own setting, points the program at it.
+    ''' </summary>
+    Sub New()
+        If IO.Directory.Exists(Data) Then IO.Directory.Delete(Data, True)
+        My.Computer.FileSystem.CopyDirectory(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data"), Data)
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Server = UpdateServer.UpdateServer.Start(Port, Data)
+        NewDatabase()
+        PointAt("localhost:" & Port)
+        LoadAccess()
+        IO.File.Delete(UpdateLog)
+        IO.File.Delete(PillFolder() & "/panadol.jpg")
+    End Sub
+
+    Sub Dispose() Implements IDisposable.Dispose
+        Server.Stop()
+    End Sub
+
+    Private Sub PointAt(ByVal host As String)
+        Exec("update Info set Update_URL = '" & host & "/software/update.php', Photo_URL = '" & host & "/software/PILL', Host_URL = 'localhost'")
+        ReadInfo()
+    End Sub
+
+    Private Function PillFolder() As String
+        Return IO.Path.GetDirectoryName(GetType(sqlConn).Assembly.Location) & "/PILL"
+    End Function
+
+    Private Function Log() As String
+        Return IO.File.ReadAllText(UpdateLog)
+    End Function
+
+    Private Sub AssertUpdated()
+        Assert.Equal("Amoxil,Aspirin,Panadol", DrugNames())
+        Assert.Equal(2L, CLng(Scalar("select count(*) from Pill_Cat")))
+        Assert.Equal("抗生素", Scalar("select Name_Chi from Pill_Cat where Cat_ID = 2"))
+        Assert.True(IO.File.Exists(PillFolder() & "/panadol.jpg"))
+        Assert.Equal(Date.Today.AddDays(2), Scalar("select DB_Update from Info"))
+    End Sub
+
+    Private Function DrugNames() As String
+        Return Scalar("select group_concat(Pill_Name) from (select Pill_Name from Pill_Def order by Pill_Name)").ToString
+    End Function
+
+    <Fact>
+    Sub AutomaticUpdateAtStartWhenDueFillsTheLists()
+        Exec("update Info set DB_Update = '2000-01-01 00:00:00'")
+        xConn.OLEConn.Close()
+        Dim items As String() = Nothing
+        Dim tree As String() = Nothing
+        WhileForms(AddressOf Module2.Main, Sub(f)
+                                               If TypeOf f Is Dialog1 Then CType(f, Dialog1).OK_Button.PerformClick()
+                                               If TypeOf f Is Drugs_Search Then
+                                                   items = CType(f, Drugs_Search).ListBox1.Items.Cast(Of String).ToArray()
+                                                   tree = CType(f, Drugs_Search).TreeView1.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray()
+                                               End If
+                                           End Sub)
+        Assert.Contains("Auto/Internet update", Log())
+        Assert.Equal({"Amoxil *", "Aspirin", "Panadol *"}, items)
+        Assert.Equal({"止痛藥 (2)", "抗生素 (1)"}, tree)
+        AssertUpdated()
+    End Sub
+
+    <Fact>
+    Sub ManualUpdateAddsNewAndModifiesKnownById()
+        Exec("insert into Pill_Def(Pill_ID, Pill_Name, cr_date) values (1, 'Old name', '2000-01-01 00:00:00')")
+        Exec("insert into Pill_Cat(Cat_ID, Name_Chi) values (2, '舊分類')")
+        ReadInfo()
+        LoadAccess()
+        Using u As New Update
+            u.Show()
+            u.Btn_OK.PerformClick()
+            Assert.Equal("更新完成! 新增: 3, 修改: 2", u.Label1.Text)
+        End Using
+        Assert.Contains("Manual/Internet update", Log())
+        Assert.Contains("?lastupdate=2000-01-01", Log())
+        AssertUpdated()
+        Assert.Equal("必理痛", Scalar("select Name_Chi from Pill_Def where Pill_ID = 1"))
+    End Sub
+
+    <Fact>
+    Sub CheckUpdateDataThenNextRequestSendsLastUpdate()
+        Assert.True(Check_Update_Data())
+        AssertUpdated()
+        ReadInfo()
+        Assert.Equal(Format$(Date.Today, "yyyy-MM-dd"), Db_update)
+        IO.File.Delete(UpdateLog)
+        Assert.True(Check_Update_Data())
+        Assert.Contains("?lastupdate=" & Db_update, Log())
+        Assert.Contains("No new records to update!", Log())
+        Assert.Equal(3L, CLng(Scalar("select count(*) from Pill_Def")))
+    End Sub
+
+    <Fact>
+    Sub OnlyDrugsChangedAfterNewestLocalDateAreSent()
+        Exec("insert into Pill_Def(Pill_ID, Pill_Name, cr_date) values (9, 'Local', '2026-02-01 08:00:00')")
+        ReadInfo()
+        Assert.True(Check_Update_Data())
+        Assert.Equal("Amoxil,Aspirin,Local", DrugNames())
+    End Sub
+
+    <Fact>
+    Sub PhotoNameLeavingPillIsRefused()
+        Dim feed As String = IO.File.ReadAllText(Data & "/drugs.xml").Replace("<photo_path>panadol.jpg</photo_path>", "<photo_path>../panadol.jpg</photo_path>")
+        IO.File.WriteAllText(Data & "/drugs.xml", feed)
+        IO.File.Copy(Data & "/PILL/panadol.jpg", Data & "/panadol.jpg")
+        Dim outside As String = IO.Path.GetDirectoryName(PillFolder()) & "/panadol.jpg"
+        IO.File.Delete(outside)
+        Using u As New Update
+            u.Show()
+            u.Btn_OK.PerformClick()
+        End Using
+        Assert.Contains("Photo name : ../panadol.jpg  FAIL", Log())
+        Assert.Contains("Photo name : amoxil.jpg  OK", Log())
+        Assert.False(IO.File.Exists(outside))
+        Assert.True(Check_Update_Data())
+        Assert.Contains("Photo name : ../panadol.jpg  FAIL", Log().Substring(Log().LastIndexOf("Start update")))
+        Assert.False(IO.File.Exists(outside))
+    End Sub
+
+    <Fact>
+    Sub UnreachableServerChangesNothingAndStaysDue()
+        Server.Stop()
+        Using u As New Update
+            u.Show()
+            u.Btn_OK.PerformClick()
+            Assert.Equal("找不到更新網站", u.Label1.Text)
+        End Using
+        Assert.False(Check_Update_Data())
+        Assert.Contains("Cannot not connect update server!", Log())
+        Assert.Contains("Fail! Cannot not read remote datafile!", Log())
+        Assert.Empty(DrugNames())
+        Assert.Equal(DBNull.Value, Scalar("select DB_Update from Info"))
+    End Sub
+
+    <Fact>
+    Sub UnreadableFeedGivesErrorCode1500()
+        Exec("update Info set Update_URL = 'localhost:" & Port & "/software/PILL/panadol.jpg'")
+        ReadInfo()
+        Using u As New Update
+            u.Show()
+            u.Btn_OK.PerformClick()
+            Assert.Equal("更新失敗! Error Code:(1500)", u.Label1.Text)
+        End Using
+        Assert.Contains("Error! Fail XML File.", Log())
+        Assert.Empty(DrugNames())
+    End Sub
+
+    <Fact>
+    Sub NothingToUpdate()
+        Exec("insert into Pill_Def(Pill_ID, Pill_Name, cr_date) values (9, 'Local', '2026-12-01 08:00:00')")
+        ReadInfo()
+        Using u As New Update
+            u.Show()
+            u.Btn_OK.PerformClick()
+        End Using
+        Assert.Contains("No new records to update!", Log())
+        Assert.Equal("Local", DrugNames())
+    End Sub
+
+End Class
