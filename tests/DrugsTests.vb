@@ -15,12 +15,15 @@ Public Class DrugsTests
     Sub FirstStartCreatesDatabaseAndInfoThenDialogCancelEnds()
         If xConn IsNot Nothing Then xConn.OLEConn.Close()
         IO.File.Delete(New sqlConn().db)
+        IO.File.Delete(UpdateLog)
         Dim opened As New List(Of String)
         WhileForms(AddressOf Module2.Main, Sub(f)
                                                opened.Add(f.GetType().Name)
                                                If TypeOf f Is Dialog1 Then CType(f, Dialog1).Cancel_Button.PerformClick()
                                            End Sub)
-        Assert.Equal({"Update", "Dialog1"}, opened)
+        Assert.Equal("Dialog1", opened.Last())
+        Assert.DoesNotContain("Drugs_Search", opened)
+        Assert.Contains("Auto/Internet update", IO.File.ReadAllText(UpdateLog))
         Assert.True(IO.File.Exists(xConn.db))
         Update_URL = "" : Host_URL = "" : UpdatePeriod = 0
         Assert.True(ReadInfo())
@@ -29,6 +32,18 @@ Public Class DrugsTests
         Assert.Equal(2, UpdatePeriod)
         Assert.Equal(1L, CLng(Scalar("select count(*) from Info")))
         Assert.True(IO.Directory.Exists(IO.Path.GetDirectoryName(GetType(sqlConn).Assembly.Location) & "/PILL"))
+    End Sub
+
+    <Fact>
+    Sub StartWritesItsVersionIntoConfigFirstRow()
+        IO.File.WriteAllText("config.XML", "<config><file><name>Drugs</name><version>0.9</version><updatelocation>http://localhost/v.xml</updatelocation></file>" &
+                             "<file><name>Other</name><version>0.9</version></file></config>")
+        UpdateConfigXML()
+        Dim ds As New DataSet
+        ds.ReadXml("config.XML")
+        Assert.Equal("1.0", ds.Tables("file").Rows(0)("version"))
+        Assert.Equal("http://localhost/v.xml", ds.Tables("file").Rows(0)("updatelocation"))
+        Assert.Equal("0.9", ds.Tables("file").Rows(1)("version"))
     End Sub
 
     <Fact>

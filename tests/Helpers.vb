@@ -16,6 +16,19 @@ Module Helpers
         Add_Info()
     End Sub
 
+    ''' <summary>
+    ''' Starts the update server on a free loopback port, serving a new copy of its own data in data.
+    ''' </summary>
+    Function StartUpdateServer(ByVal data As String, ByRef port As Integer) As Net.HttpListener
+        If IO.Directory.Exists(data) Then IO.Directory.Delete(data, True)
+        My.Computer.FileSystem.CopyDirectory(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data"), data)
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Return UpdateServer.UpdateServer.Start(port, data)
+    End Function
+
     Sub Exec(ByVal sql As String)
         xConn.OLEComm.CommandText = sql
         xConn.OLEComm.Connection = xConn.OLEConn

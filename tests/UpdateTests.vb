@@ -8,17 +8,11 @@ Public Class UpdateTests
     Private ReadOnly Data As String = IO.Path.Combine(IO.Path.GetTempPath(), "updateserver-data")
 
     ''' <summary>
-    ''' Each test gets a new database and the update server on a free loopback port, serving a copy
-    ''' of its own data; the Info row, the program's own setting, points the program at it.
+    ''' Each test gets a new database and the update server; the Info row, the program's own
+    ''' setting, points the program at it.
     ''' </summary>
     Sub New()
-        If IO.Directory.Exists(Data) Then IO.Directory.Delete(Data, True)
-        My.Computer.FileSystem.CopyDirectory(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data"), Data)
-        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        probe.Start()
-        Port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
-        probe.Stop()
-        Server = UpdateServer.UpdateServer.Start(Port, Data)
+        Server = StartUpdateServer(Data, Port)
         NewDatabase()
         PointAt("localhost:" & Port)
         LoadAccess()

@@ -2,7 +2,8 @@
 ' HttpListener on this machine's loopback that answers from its own data folder:
 '   /software/update.php[?lastupdate=yyyy-MM-dd]  the drug feed, computed per request
 '   /software                                     the banner page (index.html)
-'   /software/<file>                              any other file under data/, e.g. PILL/<photo>
+'   /software/<file>                              any other file under data/: PILL/<photo>,
+'                                                 LiveUpdate's version.xml and files/<filename>
 ' Start: UpdateServer.exe [port] [data folder]; the port defaults to 80, the folder to data/.
 Imports System.Net
 
