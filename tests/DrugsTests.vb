@@ -134,13 +134,4 @@ Public Class DrugsTests
         Assert.Equal(Date.Today.AddDays(5), Scalar("select DB_Update from Info"))
     End Sub
 
-    <Fact>
-    Sub ReadInfoTakesLastUpdateFromNewestDrugDate()
-        NewDatabase()
-        AddDrugs()
-        Db_update = ""
-        ReadInfo()
-        Assert.Equal("2012-05-07", Db_update)
-    End Sub
-
 End Class

@@ -33,6 +33,17 @@ Public Class UpdateTests
         Return IO.Path.GetDirectoryName(GetType(sqlConn).Assembly.Location) & "/PILL"
     End Function
 
+    ''' <summary>
+    ''' The Update dialog's OK button; returns the dialog's message.
+    ''' </summary>
+    Private Function ManualUpdate() As String
+        Using u As New Update
+            u.Show()
+            u.Btn_OK.PerformClick()
+            Return u.Label1.Text
+        End Using
+    End Function
+
     Private Function Log() As String
         Return IO.File.ReadAllText(UpdateLog)
     End Function
@@ -74,11 +85,7 @@ Public Class UpdateTests
         Exec("insert into Pill_Cat(Cat_ID, Name_Chi) values (2, '舊分類')")
         ReadInfo()
         LoadAccess()
-        Using u As New Update
-            u.Show()
-            u.Btn_OK.PerformClick()
-            Assert.Equal("更新完成! 新增: 3, 修改: 2", u.Label1.Text)
-        End Using
+        Assert.Equal("更新完成! 新增: 3, 修改: 2", ManualUpdate())
         Assert.Contains("Manual/Internet update", Log())
         Assert.Contains("?lastupdate=2000-01-01", Log())
         AssertUpdated()
@@ -113,10 +120,7 @@ Public Class UpdateTests
         IO.File.Copy(Data & "/PILL/panadol.jpg", Data & "/panadol.jpg")
         Dim outside As String = IO.Path.GetDirectoryName(PillFolder()) & "/panadol.jpg"
         IO.File.Delete(outside)
-        Using u As New Update
-            u.Show()
-            u.Btn_OK.PerformClick()
-        End Using
+        ManualUpdate()
         Assert.Contains("Photo name : ../panadol.jpg  FAIL", Log())
         Assert.Contains("Photo name : amoxil.jpg  OK", Log())
         Assert.False(IO.File.Exists(outside))
@@ -128,11 +132,7 @@ Public Class UpdateTests
     <Fact>
     Sub UnreachableServerChangesNothingAndStaysDue()
         Server.Stop()
-        Using u As New Update
-            u.Show()
-            u.Btn_OK.PerformClick()
-            Assert.Equal("找不到更新網站", u.Label1.Text)
-        End Using
+        Assert.Equal("找不到更新網站", ManualUpdate())
         Assert.False(Check_Update_Data())
         Assert.Contains("Cannot not connect update server!", Log())
         Assert.Contains("Fail! Cannot not read remote datafile!", Log())
@@ -144,11 +144,7 @@ Public Class UpdateTests
     Sub UnreadableFeedGivesErrorCode1500()
         Exec("update Info set Update_URL = 'localhost:" & Port & "/software/PILL/panadol.jpg'")
         ReadInfo()
-        Using u As New Update
-            u.Show()
-            u.Btn_OK.PerformClick()
-            Assert.Equal("更新失敗! Error Code:(1500)", u.Label1.Text)
-        End Using
+        Assert.Equal("更新失敗! Error Code:(1500)", ManualUpdate())
         Assert.Contains("Error! Fail XML File.", Log())
         Assert.Empty(DrugNames())
     End Sub
@@ -157,10 +153,7 @@ Public Class UpdateTests
     Sub NothingToUpdate()
         Exec("insert into Pill_Def(Pill_ID, Pill_Name, cr_date) values (9, 'Local', '2026-12-01 08:00:00')")
         ReadInfo()
-        Using u As New Update
-            u.Show()
-            u.Btn_OK.PerformClick()
-        End Using
+        ManualUpdate()
         Assert.Contains("No new records to update!", Log())
         Assert.Equal("Local", DrugNames())
     End Sub
