@@ -8,8 +8,8 @@ Public Class UpdateTests
     Private ReadOnly Data As String = IO.Path.Combine(IO.Path.GetTempPath(), "updateserver-data")
 
     ''' <summary>
-    ''' Each test gets a new database and the update server; the Info row, the program's own
-    ''' setting, points the program at it.
+    ''' Each test gets a new database, the PILL folder as Main makes it, and the update server; the
+    ''' Info row, the program's own setting, points the program at it.
     ''' </summary>
     Sub New()
         Server = StartUpdateServer(Data, Port)
@@ -17,6 +17,7 @@ Public Class UpdateTests
         PointAt("localhost:" & Port)
         LoadAccess()
         IO.File.Delete(UpdateLog)
+        IO.Directory.CreateDirectory(PillFolder())
         IO.File.Delete(PillFolder() & "/panadol.jpg")
     End Sub
 
