@@ -37,6 +37,7 @@ Partial Class Update
         Me.URLtxt.Name = "URLtxt"
         Me.URLtxt.Size = New System.Drawing.Size(245, 89)
         Me.URLtxt.TabIndex = 0
+        Me.URLtxt.WordWrap = False
         Me.URLtxt.Text = ""
         '
         'Label1
