@@ -47,6 +47,15 @@ Public Class LiveUpdateTests
     End Sub
 
     <Fact>
+    Sub VersionsCompareNumberByNumber()
+        Offer("1.0.1")
+        Using form As New Autoupdate
+            Assert.True(form.ReadXML(Config))
+        End Using
+        Assert.Equal("new", IO.File.ReadAllText("Sample.exe"))
+    End Sub
+
+    <Fact>
     Sub SameVersionDownloadsNothing()
         Offer("1.0")
         Using form As New Autoupdate

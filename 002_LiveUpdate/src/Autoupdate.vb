@@ -40,6 +40,7 @@ Public Class Autoupdate
             ' End the application
             Application.Exit()
         Catch ex As Exception
+            txtbox1.Text += ControlChars.NewLine & ex.Message
         End Try
 
     End Sub
@@ -81,7 +82,7 @@ Public Class Autoupdate
             End If
 
             'v1.0.0
-            If Val(_sVersion) < Val(_dVersion) Then
+            If New Version(_sVersion) < New Version(_dVersion) Then
 
                 If File.Exists(sRemoteFile) = True Then
                     File.Delete(sRemoteFile)
@@ -109,6 +110,8 @@ Public Class Autoupdate
             ds.Dispose()
             du.Dispose()
         Catch ex As Exception
+            txtbox1.Text += ControlChars.NewLine & ex.Message
+            lReturn = False
         End Try
 
         Return lReturn
