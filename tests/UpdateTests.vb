@@ -82,7 +82,7 @@ Public Class UpdateTests
 
     <Fact>
     Sub ManualUpdateAddsNewAndModifiesKnownById()
-        Exec("insert into Pill_Def(Pill_ID, Pill_Name, cr_date) values (1, 'Old name', '2000-01-01 00:00:00')")
+        Exec("insert into Pill_Def(Pill_ID, Pill_Name, cr_date) values (3, 'Old name', '2000-01-01 00:00:00')")
         Exec("insert into Pill_Cat(Cat_ID, Name_Chi) values (2, '舊分類')")
         ReadInfo()
         LoadAccess()
@@ -90,13 +90,35 @@ Public Class UpdateTests
         Assert.Contains("Manual/Internet update", Log())
         Assert.Contains("?lastupdate=2000-01-01", Log())
         AssertUpdated()
-        Assert.Equal("必理痛", Scalar("select Name_Chi from Pill_Def where Pill_ID = 1"))
+        Assert.Equal("阿士匹靈", Scalar("select Name_Chi from Pill_Def where Pill_ID = 3"))
+        Assert.Equal("Aspirin", DS1.Tables("Pill_Def").Select("Pill_ID = 3")(0)("Name"))
+        Assert.Equal("抗生素", DS1.Tables("Pill_Cat").Select("Cat_ID = 2")(0)("Name_Chi"))
+    End Sub
+
+    <Fact>
+    Sub FeedRowFaultsSkipOnlyThatRow()
+        Dim feed As String = IO.File.ReadAllText(Data & "/drugs.xml").Replace("<cr_date>2026-01-10 09:00:00</cr_date><photo_path>", "<cr_date></cr_date><photo_path>")
+        Dim aspirin As String = feed.Substring(feed.LastIndexOf("  <drug>"), feed.IndexOf("  <category>") - feed.LastIndexOf("  <drug>"))
+        IO.File.WriteAllText(Data & "/drugs.xml", feed.Replace(aspirin, aspirin & aspirin))
+        Assert.Equal("更新完成! 新增: 5, 修改: 0", ManualUpdate())
+        Assert.Contains("4 : Aspirin FAIL!", Log())
+        AssertUpdated()
+        NewDatabase()
+        PointAt("localhost:" & Port)
+        IO.File.Delete(UpdateLog)
+        Assert.True(Check_Update_Data())
+        Assert.Contains("4 : Aspirin FAIL!", Log())
+        Assert.Contains("Add(3), Modify(0)", Log())
+        AssertUpdated()
     End Sub
 
     <Fact>
     Sub CheckUpdateDataThenNextRequestSendsLastUpdate()
+        Exec("insert into Pill_Def(Pill_ID, Pill_Name, cr_date) values (3, 'Old name', '2000-01-01 00:00:00')")
+        ReadInfo()
         Assert.True(Check_Update_Data())
         AssertUpdated()
+        Assert.Equal("Aspirin", DS1.Tables("Pill_Def").Select("Pill_ID = 3")(0)("Name"))
         ReadInfo()
         Assert.Equal(Format$(Date.Today, "yyyy-MM-dd"), Db_update)
         IO.File.Delete(UpdateLog)

@@ -27,7 +27,7 @@ Public Class Drugs_Search
         Try
             ' This gives the detail pane the same background colour as a drug page before any drug
             ' is chosen.
-            Me.WebBrowser1.Document.OpenNew(False)
+            If Me.WebBrowser1.Document IsNot Nothing Then Me.WebBrowser1.Document.OpenNew(False)
             WebBrowser1.DocumentText = strHTML
             Me.WebBrowser1.Document.Write(strHTML)
         Catch ex As Exception

@@ -170,6 +170,7 @@ Module Module2
             Dim ReadStream As New StreamReader(tmpstream, System.Text.Encoding.UTF8, False)
 
             myresponses = ReadStream.ReadToEnd() 'Read the whole response
+            ReadStream.Close()
             dsDrugList = New DataSet
             Dim xmlSettings As New XmlReaderSettings()
             ' With DTDs prohibited and no resolver, the feed cannot make the reader fetch or
@@ -330,6 +331,9 @@ Module Module2
                     dsRow = DS1.Tables("Pill_Def").Rows.Count - 1   'Last row in the table
                 Else
                     AddRecord = False
+                    ' Find gives the row's place in the sorted view; the lines below need its place
+                    ' in the table.
+                    dsRow = DS1.Tables("Pill_Def").Rows.IndexOf(DS1.Tables("Pill_Def").DefaultView(dsRow).Row)
                 End If
 
                 DS1.Tables("Pill_Def").Rows(dsRow)("Name") = strname  '---update field-----
@@ -344,9 +348,8 @@ Module Module2
                 DS1.Tables("Pill_Def").Rows(dsRow)("caution") = strcaution
                 DS1.Tables("Pill_Def").Rows(dsRow)("indications") = strindication
 
-                ' Date.Parse throws on an empty or unreadable cr_date. The outer Catch then ends
-                ' the whole run, skipping the remaining drugs and all categories.
-                DS1.Tables("Pill_Def").Rows(dsRow)("cr_date") = Date.Parse(strcrdate)
+                ' An empty or unreadable cr_date leaves the row's date as it was.
+                If IsDate(strcrdate) Then DS1.Tables("Pill_Def").Rows(dsRow)("cr_date") = Date.Parse(strcrdate)
                 DS1.Tables("Pill_Def").Rows(dsRow)("photo_path") = imagepath
 
                 If AddRecord Then
@@ -401,10 +404,11 @@ Module Module2
                     Comm.Parameters.AddWithValue("?", imagepath)
                     Comm.ExecuteNonQuery()
                 Catch ex As Exception
+                    WriteLog("Update (Drug/info): " & UpdateNum & " : " & strname & " FAIL! Reason:" & ex.Message)
+                    Continue For
                 End Try
 
-                ' This counts every processed row, because errors from the statement above are
-                ' caught and dropped.
+                ' Only rows whose statement ran are counted.
                 If AddRecord Then
                     Update_Add = Update_Add + 1
                 Else
@@ -472,6 +476,8 @@ Module Module2
                         Comm.Parameters.AddWithValue("?", dsDrugList.Tables(2).Rows(i)("remark").ToString)
                         Comm.ExecuteNonQuery()
                     Catch ex As Exception
+                        WriteLog("Update (Catalogue): " & UpdateNum & " : " & dsDrugList.Tables(2).Rows(i)("namechi").ToString & " FAIL! Reason:" & ex.Message)
+                        Continue For
                     End Try
 
                     WriteLog("Update (Catalogue): " & UpdateNum & " : " & dsDrugList.Tables(2).Rows(i)("namechi").ToString & " OK")
@@ -541,15 +547,18 @@ Module Module2
             End If
 
             '---ONCE LOADED XML DATA SUCCESSFULLY, PROCEED TO UPDATE DRUGS FILES---
-            Check_Any()  '---update drug and photo---
+            If Not Check_Any() Then  '---update drug and photo---
+                WriteLog_Close()
+                Return False
+            End If
             WriteLog("Drugs update summary: Add(" & Update_Add.ToString & "), Modify(" & Update_Modify.ToString & ")")
 
             WriteLog("Update Success!")
 
             Application.DoEvents()
 
-            ' This is reached whatever Check_Any returned, so the next due date moves forward once
-            ' the feed has been read.
+            ' This is reached only when Check_Any succeeded, so the next due date moves forward once
+            ' the feed has been applied.
             Update_Date(Date.Today)
 
             Check_Update_Data = True
@@ -874,6 +883,7 @@ Module Module2
         Try
             Dim ReadStream As New StreamReader(tmpstream, System.Text.Encoding.UTF8, False)
             myresponses = ReadStream.ReadToEnd()
+            ReadStream.Close()
         Catch ex As Exception
         End Try
 

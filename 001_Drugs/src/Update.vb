@@ -127,13 +127,18 @@ Public Class Update
                     Tmp_cat_name = .Tables(1).Rows(i).Item("cat_name").ToString
 
                     Dim X As Integer = DS1.Tables("Pill_Def").defaultview.Find(Val(Tmp_ID))
+                    Dim X1 As Integer
                     If X = -1 Then      '沒有這個資料，新增一筆
                         AddRecord = True
                         DS1.Tables("Pill_Def").Rows.Add(New Object() {Tmp_Pill_Name})
                         DS1.Tables("Pill_Def1").Rows.Add(New Object() {Tmp_Pill_Name})
                         X = DS1.Tables("Pill_Def").Rows.Count - 1
+                        X1 = DS1.Tables("Pill_Def1").Rows.Count - 1
                     Else                '有資料，修改這一筆
                         AddRecord = False
+                        ' Find gives the row's place in the sorted view; each table's own row is used below.
+                        X = DS1.Tables("Pill_Def").Rows.IndexOf(DS1.Tables("Pill_Def").DefaultView(X).Row)
+                        X1 = DS1.Tables("Pill_Def1").Rows.IndexOf(DS1.Tables("Pill_Def1").Select("Pill_ID = " & Val(Tmp_ID))(0))
                     End If
 
                     DS1.Tables("Pill_Def").Rows(X).Item("Name") = Tmp_Pill_Name
@@ -147,24 +152,25 @@ Public Class Update
                     DS1.Tables("Pill_Def").Rows(X).Item("others") = Tmp_others
                     DS1.Tables("Pill_Def").Rows(X).Item("caution") = Tmp_caution
                     DS1.Tables("Pill_Def").Rows(X).Item("indications") = Tmp_indication
-                    DS1.Tables("Pill_Def").Rows(X).Item("cr_date") = DateTime.Parse(Tmp_cr_date)
+                    ' An empty or unreadable cr_date leaves the row's date as it was.
+                    If IsDate(Tmp_cr_date) Then DS1.Tables("Pill_Def").Rows(X).Item("cr_date") = DateTime.Parse(Tmp_cr_date)
                     DS1.Tables("Pill_Def").Rows(X).Item("photo_path") = Tmp_Photo_path
                     DS1.Tables("Pill_Def").Rows(X).Item("cat_name") = Tmp_cat_name
 
-                    DS1.Tables("Pill_Def1").Rows(X).Item("Name") = Tmp_Pill_Name
-                    DS1.Tables("Pill_Def1").Rows(X).Item("Name_Chi") = Tmp_Name_Chi
-                    DS1.Tables("Pill_Def1").Rows(X).Item("Cat_ID") = Val(Tmp_cat_id)
-                    DS1.Tables("Pill_Def1").Rows(X).Item("unit_type") = Tmp_Unit_Type
-                    DS1.Tables("Pill_Def1").Rows(X).Item("purpose") = Tmp_Purpose
-                    DS1.Tables("Pill_Def1").Rows(X).Item("objects") = Tmp_object
-                    DS1.Tables("Pill_Def1").Rows(X).Item("direction") = Tmp_direction
-                    DS1.Tables("Pill_Def1").Rows(X).Item("effects") = Tmp_effects
-                    DS1.Tables("Pill_Def1").Rows(X).Item("others") = Tmp_others
-                    DS1.Tables("Pill_Def1").Rows(X).Item("caution") = Tmp_caution
-                    DS1.Tables("Pill_Def1").Rows(X).Item("indications") = Tmp_indication
-                    DS1.Tables("Pill_Def1").Rows(X).Item("cr_date") = DateTime.Parse(Tmp_cr_date)
-                    DS1.Tables("Pill_Def1").Rows(X).Item("photo_path") = Tmp_Photo_path
-                    DS1.Tables("Pill_Def1").Rows(X).Item("cat_name") = Tmp_cat_name
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("Name") = Tmp_Pill_Name
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("Name_Chi") = Tmp_Name_Chi
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("Cat_ID") = Val(Tmp_cat_id)
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("unit_type") = Tmp_Unit_Type
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("purpose") = Tmp_Purpose
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("objects") = Tmp_object
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("direction") = Tmp_direction
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("effects") = Tmp_effects
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("others") = Tmp_others
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("caution") = Tmp_caution
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("indications") = Tmp_indication
+                    If IsDate(Tmp_cr_date) Then DS1.Tables("Pill_Def1").Rows(X1).Item("cr_date") = DateTime.Parse(Tmp_cr_date)
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("photo_path") = Tmp_Photo_path
+                    DS1.Tables("Pill_Def1").Rows(X1).Item("cat_name") = Tmp_cat_name
 
                     Dim SqlValues As New List(Of Object)
 
@@ -216,6 +222,8 @@ Public Class Update
                         Next
                         MYCMD.ExecuteNonQuery()
                     Catch ex As Exception
+                        WriteLog("Update (Drug/info): " & UpdateNum & " : " & Tmp_Pill_Name & " FAIL! Reason:" & ex.Message)
+                        Continue For
                     End Try
 
                     If AddRecord Then
@@ -255,6 +263,7 @@ Public Class Update
                             AddRecord = True
                         Else                '有資料，修改這一筆
                             AddRecord = False
+                            X = DS1.Tables("Pill_Cat").Rows.IndexOf(DS1.Tables("Pill_Cat").DefaultView(X).Row)
                         End If
                         DS1.Tables("Pill_Cat").Rows(X).Item("name_chi") = .Tables(2).Rows(i1).Item("namechi").ToString
                         DS1.Tables("Pill_Cat").Rows(X).Item("name_eng") = .Tables(2).Rows(i1).Item("nameeng").ToString
@@ -287,6 +296,8 @@ Public Class Update
                             Next
                             MYCMD.ExecuteNonQuery()
                         Catch ex As Exception
+                            WriteLog("Update (Catalogue/Info): " & UpdateNum & " : " & .Tables(2).Rows(i1).Item("namechi").ToString & " FAIL! Reason:" & ex.Message)
+                            Continue For
                         End Try
 
                         If AddRecord Then
