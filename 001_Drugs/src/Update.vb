@@ -38,7 +38,7 @@ Public Class Update
         End If
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_Close.Click
+    Private Sub Btn_Close_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_Close.Click
         Me.Close()
     End Sub
 
@@ -368,25 +368,25 @@ Public Class Update
         Label1.Text = "更新藥名功能"
         Application.DoEvents()
 
-        Dim myMessage As String
+        Dim strRemoteURL As String
         If Db_update = "" Then
-            myMessage = "http://" & Update_URL
+            strRemoteURL = "http://" & Update_URL
         Else
-            myMessage = "http://" & Update_URL & "?lastupdate=" & Db_update
+            strRemoteURL = "http://" & Update_URL & "?lastupdate=" & Db_update
         End If
-        WriteLog("Connecting server :" & myMessage)
+        WriteLog("Connecting server :" & strRemoteURL)
 
-        URLtxt.Text = Trim(GetURL(myMessage))
+        URLtxt.Text = Trim(GetURL(strRemoteURL))
         Application.DoEvents()
 
         If URLtxt.Text <> "" Then
             '把網頁存起來
-            Dim A As String
+            Dim XMLFile As String
             Try
-                A = "updateDB.xml"
-                URLtxt.SaveFile(A, RichTextBoxStreamType.UnicodePlainText)
+                XMLFile = "updateDB.xml"
+                URLtxt.SaveFile(XMLFile, RichTextBoxStreamType.UnicodePlainText)
                 Application.DoEvents()
-                WriteLog("Write update data in file as " & A)
+                WriteLog("Write update data in file as " & XMLFile)
             Catch ex As Exception
                 WriteLog("Fail! Save XML to local!")
                 Label1.Text = "更新失敗! Error Code:(1900)"
@@ -405,14 +405,14 @@ Public Class Update
                 Return False
             End If
 
-            If Load_XML(A) Then
+            If Load_XML(XMLFile) Then
                 WriteLog("Update Success!")
                 Label1.Text = "更新完成!"
                 Label1.Text = Label1.Text & " 新增: " & Update_Add.ToString & ", 修改: " & Update_Modify.ToString
                 Application.DoEvents()
                 UpdateFile = True
                 Try
-                    IO.file.Delete(A)
+                    IO.file.Delete(XMLFile)
                 Catch ex As Exception
                 End Try
             Else
@@ -448,7 +448,7 @@ Public Class Update
         Btn_OK.Enabled = False
     End Function
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_OK.Click
+    Private Sub Btn_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_OK.Click
         Btn_OK.Enabled = False
         If UpdateFile(1) Then
             Btn_OK.Enabled = True
