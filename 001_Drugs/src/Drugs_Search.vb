@@ -54,10 +54,9 @@ Public Class Drugs_Search
             TreeView1.Nodes.Clear()
             ' With no tables loaded, both lists are left empty and False is returned.
             If DS1.Tables.Count = 0 Then Return False
-            Dim Dub1 As String
+            Dim strItem As String
 
 
-            Dim tmpdate As DataTable = DS1.Tables("Pill_Def1").GetChanges
             DS1.Tables("Pill_Def1").DefaultView.ApplyDefaultSort = True
             DS1.Tables("Pill_Def1").DefaultView.Sort = "Name"
             DS1.Tables("Pill_Def1").DefaultView.ApplyDefaultSort = True
@@ -76,22 +75,22 @@ Public Class Drugs_Search
             ListBox1.Font = New Font("Arial", 9.75, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
 
             For i = 0 To DS1.Tables("Pill_Def1").Rows.Count - 1
-                Dub1 = DS1.Tables("Pill_Def1").Rows(i).Item("Name").ToString
+                strItem = DS1.Tables("Pill_Def1").Rows(i).Item("Name").ToString
 
                 '若有相片則顯示是/否
                 If DS1.Tables("Pill_Def1").Rows(i).Item("Photo_path").ToString <> "" Then
                     ' The " *" suffix pairs with the "*附有藥物相片" status label.
-                    Dub1 = Dub1 & " *"
+                    strItem = strItem & " *"
                 End If
 
-                ListBox1.Items.Add(Dub1)
+                ListBox1.Items.Add(strItem)
                 For j = 0 To TreeView1.Nodes.Count - 1
                     DS1.GetChanges()
                     ' Matching compares against the bare category name. The counts are appended
                     ' only after this loop. A drug whose Cat_Name matches no category appears in
                     ' the list but not in the tree, and only the first matching category gets it.
                     If TreeView1.Nodes(j).Text = DS1.Tables("Pill_Def1").Rows(i).Item("Cat_Name").ToString Then
-                        TreeView1.Nodes(j).Nodes.Add(i, Dub1)
+                        TreeView1.Nodes(j).Nodes.Add(i, strItem)
                         TreeView1.Nodes(j).Nodes(TreeView1.Nodes(j).Nodes.Count - 1).NodeFont = New Font("Arial", 9.75, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
                         ' The Tag holds the Pill_Def1 row index, which equals this drug's ListBox1
                         ' index. Selecting the node selects that list entry.
@@ -181,12 +180,12 @@ Public Class Drugs_Search
     ''' Returns the number of ancestors, so a drug under a category gives 1. A top-level node falls
     ''' through to the default 0.
     ''' </summary>
-    Function GetNodeLevel(ByVal ojbNode As TreeNode) As Double
+    Function GetNodeLevel(ByVal objNode As TreeNode) As Double
 
         Dim X As Integer = 0
         Dim y As TreeNode
         Try
-            y = ojbNode
+            y = objNode
             While y.Parent IsNot Nothing
                 X += 1
                 y = y.Parent
@@ -213,7 +212,7 @@ Public Class Drugs_Search
     End Sub
 
 
-    Function MemoSplash(ByVal Input_Text As String) As String
+    Function MemoToHTML(ByVal Input_Text As String) As String
         Dim I As Integer
         Dim Ret_Text As String = ""
         Try
@@ -236,10 +235,7 @@ Public Class Drugs_Search
         Return Ret_Text
     End Function
 
-    Private Sub CreateWWW(ByVal Listindex As Integer)
-        Dim str_Row As String = Listindex.ToString
-        If str_Row = "" Then Exit Sub
-        Dim nRow As Integer = Val(str_Row)
+    Private Sub CreateWWW(ByVal nRow As Integer)
 
         TempWWW = ""
 
@@ -269,55 +265,55 @@ Public Class Drugs_Search
         '分類
         If DS1.Tables("Pill_Def1").Rows(nRow).Item("cat_name").ToString <> "" Then
             TempWWW &= "<p><b><font size='4'>【藥物分類】</font></b>"
-            TempWWW &= "<BR> " & MemoSplash(DS1.Tables("Pill_Def1").Rows(nRow).Item("cat_name").ToString) & "</P>"
+            TempWWW &= "<BR> " & MemoToHTML(DS1.Tables("Pill_Def1").Rows(nRow).Item("cat_name").ToString) & "</P>"
         End If
 
         '適應症
         If DS1.Tables("Pill_Def1").Rows(nRow).Item("Objects").ToString <> "" Then
             TempWWW &= "<p><b><font size='4'>【適應症】</font></b>"
-            TempWWW &= "<BR> " & MemoSplash(DS1.Tables("Pill_Def1").Rows(nRow).Item("Objects").ToString) & "</P>"
+            TempWWW &= "<BR> " & MemoToHTML(DS1.Tables("Pill_Def1").Rows(nRow).Item("Objects").ToString) & "</P>"
         End If
 
         '藥理作用
         If DS1.Tables("Pill_Def1").Rows(nRow).Item("Purpose").ToString <> "" Then
             TempWWW &= "<p><b><font size='4'>【藥理作用】</font></b>"
-            TempWWW &= "<BR> " & MemoSplash(DS1.Tables("Pill_Def1").Rows(nRow).Item("Purpose").ToString) & "</P>"
+            TempWWW &= "<BR> " & MemoToHTML(DS1.Tables("Pill_Def1").Rows(nRow).Item("Purpose").ToString) & "</P>"
         End If
 
         '劑型
         If DS1.Tables("Pill_Def1").Rows(nRow).Item("Unit_Type").ToString <> "" Then
             TempWWW &= "<p><b><font size='4'>【劑型/劑量】</font></b>"
-            TempWWW &= "<BR>" & MemoSplash(DS1.Tables("Pill_Def1").Rows(nRow).Item("Unit_Type").ToString) & "</P>"
+            TempWWW &= "<BR>" & MemoToHTML(DS1.Tables("Pill_Def1").Rows(nRow).Item("Unit_Type").ToString) & "</P>"
         End If
 
         '用法
         If DS1.Tables("Pill_Def1").Rows(nRow).Item("Direction").ToString <> "" Then
             TempWWW &= "<p><b><font size='4'>【用法/用量】</font></b>"
-            TempWWW &= "<BR>" & MemoSplash(DS1.Tables("Pill_Def1").Rows(nRow).Item("Direction").ToString) & "</P>"
+            TempWWW &= "<BR>" & MemoToHTML(DS1.Tables("Pill_Def1").Rows(nRow).Item("Direction").ToString) & "</P>"
         End If
 
         '副作用
         If DS1.Tables("Pill_Def1").Rows(nRow).Item("Effects").ToString <> "" Then
             TempWWW &= "<p><b><font size='4'>【副作用】</font></b>"
-            TempWWW &= "<BR>" & MemoSplash(DS1.Tables("Pill_Def1").Rows(nRow).Item("Effects").ToString) & "</P>"
+            TempWWW &= "<BR>" & MemoToHTML(DS1.Tables("Pill_Def1").Rows(nRow).Item("Effects").ToString) & "</P>"
         End If
 
         '交互作用
         If DS1.Tables("Pill_Def1").Rows(nRow).Item("others").ToString <> "" Then
             TempWWW &= "<p><b><font size='4'>【交互作用】</font></b>"
-            TempWWW &= "<BR>" & MemoSplash(DS1.Tables("Pill_Def1").Rows(nRow).Item("others").ToString) & "</P>"
+            TempWWW &= "<BR>" & MemoToHTML(DS1.Tables("Pill_Def1").Rows(nRow).Item("others").ToString) & "</P>"
         End If
 
         '注意事項
         If DS1.Tables("Pill_Def1").Rows(nRow).Item("caution").ToString <> "" Then
             TempWWW &= "<p><b><font size='4'>【注意事項】</font></b>"
-            TempWWW &= "<BR>" & MemoSplash(DS1.Tables("Pill_Def1").Rows(nRow).Item("caution").ToString) & "</P>"
+            TempWWW &= "<BR>" & MemoToHTML(DS1.Tables("Pill_Def1").Rows(nRow).Item("caution").ToString) & "</P>"
         End If
 
         '使用禁忌
         If DS1.Tables("Pill_Def1").Rows(nRow).Item("indications").ToString <> "" Then
             TempWWW &= "<p><b><font size='4'>【使用禁忌】</font></b>"
-            TempWWW &= "<BR>" & MemoSplash(DS1.Tables("Pill_Def1").Rows(nRow).Item("indications").ToString) & "</P>"
+            TempWWW &= "<BR>" & MemoToHTML(DS1.Tables("Pill_Def1").Rows(nRow).Item("indications").ToString) & "</P>"
         End If
 
         '參考編號
