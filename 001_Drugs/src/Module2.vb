@@ -102,7 +102,6 @@ Module Module2
             End If '-- If New Db or the update date has passed, update data ---
 
             Dim xdial As New Dialog1
-            Dim ds As New Drugs_Search
             xdial.ShowDialog()
             If xdial.DialogResult = DialogResult.OK Then
                 Drugs_Search.ShowDialog()
@@ -152,8 +151,6 @@ Module Module2
     Public Function XML_Remote(ByVal RemoteURL As String) As Boolean
         XML_Remote = False
 
-        Dim myMemStream As New System.IO.MemoryStream()
-        Dim MyStreamWriter = New System.IO.StreamWriter(myMemStream)
         If RemoteURL = "" Then Return False  'No Remote URL exist
         Dim mywebs As New System.Net.WebClient()
         Dim tmpstream As System.IO.Stream
@@ -200,7 +197,7 @@ Module Module2
 
         End Try
 
-        Dim Sqlstr1, tmpsqlstr As String
+        Dim Sqlstr1 As String
         Try
             Sqlstr1 = " SELECT "
             Sqlstr1 = Sqlstr1 + " Pill_Def.Pill_Name AS Name,         Pill_Def.Pill_ID,     Pill_Def.Photo_Path, Pill_Def.WWW,      Pill_Def.Name_Chi, "
@@ -210,8 +207,7 @@ Module Module2
             Sqlstr1 = Sqlstr1 + " FROM Pill_Def LEFT JOIN Pill_Cat ON Pill_Def.Cat_ID = Pill_Cat.Cat_ID "
             Sqlstr1 = Sqlstr1 + " ORDER BY Pill_Def.Pill_Name "
 
-            tmpsqlstr = Sqlstr1
-            Dim da As New System.Data.OleDb.OleDbDataAdapter(tmpsqlstr, xConn.OLEConn)
+            Dim da As New System.Data.OleDb.OleDbDataAdapter(Sqlstr1, xConn.OLEConn)
             da.Fill(DS1, "Pill_Def1")
 
             DS1.Tables("Pill_Def1").DefaultView.Sort = "Name"
@@ -228,7 +224,7 @@ Module Module2
     Public Function LoadAccess() As Boolean
 
         LoadAccess = False
-        Dim Sqlstr1, tmpsqlstr As String
+        Dim Sqlstr1 As String
         Try
             DS1 = New DataSet
             Sqlstr1 = " SELECT "
@@ -239,8 +235,7 @@ Module Module2
             Sqlstr1 = Sqlstr1 + " FROM Pill_Def LEFT JOIN Pill_Cat ON Pill_Def.Cat_ID = Pill_Cat.Cat_ID "
             Sqlstr1 = Sqlstr1 + " ORDER BY Pill_Def.Pill_ID "   '--- SQL Statment To Create DataSet ---
 
-            tmpsqlstr = Sqlstr1
-            Dim da As New System.Data.OleDb.OleDbDataAdapter(tmpsqlstr, xConn.OLEConn)
+            Dim da As New System.Data.OleDb.OleDbDataAdapter(Sqlstr1, xConn.OLEConn)
             da.Fill(DS1, "Pill_Def")
 
             ' Check_Any's Find depends on this Pill_ID sort.
@@ -287,7 +282,7 @@ Module Module2
 
         Try
             UpdateNum = 1
-            Dim strid, strname, strcatid, strcrdate, strcategory, strcaution, strindication, strdisplay As String
+            Dim strid, strname, strcatid, strcrdate, strcaution, strindication, strdisplay As String
             Dim strpre_cmd, imagepath, strunittype, strpurpose, strobjects, strdirection, streffects, strothers As String
             Dim Comm As System.Data.OleDb.OleDbCommand
             Dim i As Integer
