@@ -133,8 +133,6 @@ Public Class Autoupdate
 
     Public Function CheckUpdate() As Boolean
 
-        Dim lReturn As Boolean = False
-
         Return ReadXML(XMLFile)
     End Function
 
